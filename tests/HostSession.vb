@@ -49,7 +49,8 @@ Friend Class HostSession
             If dialog.Modal AndAlso dialog.Visible AndAlso answered.Add(dialog) Then
                 Dim message As FieldInfo = dialog.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                 Seen.Add((dialog.GetType().Name & " " & If(message Is Nothing, "", message.GetValue(dialog))).Trim())
-                Answer(dialog)
+                ' Answered from the dialog's own loop: this timer does not tick again while its handler runs.
+                dialog.BeginInvoke(New Action(Sub() Answer(dialog)))
             End If
         Next
     End Sub
