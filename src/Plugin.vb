@@ -33,6 +33,7 @@ Friend Class Plugin : Implements Act.UI.IPlugin
 
   Private Sub ACTAPP_AfterLogon(ByVal Sender As Object, ByVal e As System.EventArgs)
 
+    Log = New Exponenciel.ACTExpo.Files.TraceLog(ThisAddon)
     ThisAddon.Registration.InitializationAfterLogon()
 
     AddonCommandInterface = New Exponenciel.ACTExpo.Command(ACTAPPL, ThisAddon, Nothing, AddressOf ShowInterface)

@@ -85,4 +85,20 @@ Public Class PluginTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ClosingTheHostLogsOffWithoutErrorAndRemovesTheMenuItem()
+        Dim host As New HostSession()
+        Dim shown As New List(Of Integer)
+        AddHandler host.App.FormClosed,
+            Sub()
+                For Each view As String In {ActApplication.ContactView, ActApplication.CompanyView, ActApplication.GroupView}
+                    host.App.ShowView(view)
+                    shown.Add(host.MenuItems().Length)
+                Next
+            End Sub
+        host.Dispose()
+        Assert.Empty(host.Seen)
+        Assert.Equal({0, 0, 0}, shown)
+    End Sub
+
 End Class
