@@ -100,6 +100,7 @@ Friend Class Plugin : Implements Act.UI.IPlugin
     ' check if the user doesn't have the administrator level
     If Not Exponenciel.ACTExpo.UserRoles.isAdministrator(ACTAPPL) Then
       MessageBox.Show("You must be an ACT! administrator to run this function!", ThisAddon.Name, MessageBoxButtons.OK, MessageBoxIcon.Error)
+      Exit Sub
     End If
 
     Dim frmACTInterface As New frmInterface

@@ -101,4 +101,16 @@ Public Class PluginTests
         Assert.Equal({0, 0, 0}, shown)
     End Sub
 
+    <Fact>
+    Public Sub OnlyAnAdministratorGetsTheDialog()
+        Using host As New HostSession(role:="Standard")
+            host.ClickMenuItem()
+            Assert.Equal({"MessageBoxForm You must be an ACT! administrator to run this function!"}, host.Seen)
+        End Using
+        Using host As New HostSession()
+            host.ClickMenuItem()
+            Assert.Equal({"frmInterface"}, host.Seen)
+        End Using
+    End Sub
+
 End Class
