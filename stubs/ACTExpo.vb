@@ -193,7 +193,7 @@ Namespace Exponenciel.ACTExpo.Registration
         Private ReadOnly app As ActApplication
         Private user As String
 
-        Public Sub New(ByVal app As ActApplication, ByVal addon As ExponencielAddon, ByVal key As Byte(), ByVal iv As Byte(), ByVal trial As Boolean)
+        Public Sub New(ByVal app As ActApplication, ByVal addon As ExponencielAddon, ByVal key As Byte(), ByVal iv As Byte(), ByVal flag As Boolean)
             Me.app = app
         End Sub
 

@@ -48,7 +48,7 @@ Namespace Act.UI
         Public Property CurrentViewName As String
         Public Property UserName As String
         Public Property UserRole As String
-        Public Property Version As Integer = 2013
+        Public Property Version As Integer
 
         Private ReadOnly layoutList As New DevComponents.Editors.ComboBoxEx With {.Dock = DockStyle.Top, .DropDownStyle = ComboBoxStyle.DropDownList}
 
