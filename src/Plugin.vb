@@ -133,6 +133,7 @@ Friend Class QBLayoutManager
       Try
         myLayout = New System.IO.FileInfo(LayoutName)
       Catch ex As Exception
+        InsertTab = 9992
       End Try
 
       'after opening the file, check if it exists
@@ -222,7 +223,7 @@ Friend Class QBLayoutManager
       myParentOfImportedNode.InsertAfter(myNodeToInsert, myNodeAfterWhichToInsert)
 
       Try
-        Dim myOutputFileName As String = fLayoutToBeModified.FullName.Replace(fLayoutToBeModified.Extension, "") & "_QB" & fLayoutToBeModified.Extension
+        Dim myOutputFileName As String = System.IO.Path.ChangeExtension(fLayoutToBeModified.FullName, Nothing) & "_QB" & fLayoutToBeModified.Extension
         Dim myOutputFile As New System.IO.FileInfo(myOutputFileName)
 
         If myOutputFile.Exists Then
@@ -349,6 +350,7 @@ Friend Class QBLayoutManager
     If myLayoutStream IsNot Nothing Then
 
       myLayoutDoc.Load(myLayoutStream)
+      myLayoutStream.Close()
 
       'find the QB Data node in the XML
       Dim tabs As System.Xml.XmlNodeList = myLayoutDoc.SelectNodes("/Layout/Object/Object/Object")

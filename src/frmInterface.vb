@@ -76,7 +76,7 @@ Public Class frmInterface
                 layoutFile = txtLayout.Text
                 ' The last three characters are taken as the extension, so "Main.CLY" gives "cly".
                 ' Any other ending leaves lyType at its default value.
-                fileExt = txtLayout.Text.Substring(txtLayout.Text.Length - 3)
+                fileExt = Microsoft.VisualBasic.Right(txtLayout.Text, 3)
                 If fileExt.ToLower = "cly" Then
                     lyType = LayoutType.Contact
                 ElseIf fileExt.ToLower = "aly" Then
@@ -100,19 +100,19 @@ Public Class frmInterface
             Case 1 'success
                 Me.Hide()
                 Plugin.ACTAPPL.UILayoutDesignerManager.RefreshAvailableLayouts()
-                Select Case Exponenciel.ACTExpo.ACTFunctions.GetCurrentViewType(Plugin.ACTAPPL)
-                    Case Exponenciel.ACTExpo.ACTFunctions.ViewType.Contacts
+                Select Case lyType
+                    Case LayoutType.Contact
                         ' For example "Main.cly" becomes "Main_QB.cly". The extension follows the
-                        ' current view, not lyType.
-                        newLayoutName = nfo.Name.Replace(nfo.Extension, "") & "_QB.cly"
-                    Case Exponenciel.ACTExpo.ACTFunctions.ViewType.Company
-                        newLayoutName = nfo.Name.Replace(nfo.Extension, "") & "_QB.aly"
+                        ' type of the layout that was copied (lyType).
+                        newLayoutName = IO.Path.GetFileNameWithoutExtension(nfo.Name) & "_QB.cly"
+                    Case LayoutType.Company
+                        newLayoutName = IO.Path.GetFileNameWithoutExtension(nfo.Name) & "_QB.aly"
                 End Select
-                ' This is attached before the selection starts, so the load of the new layout is
-                ' not missed. The handler detaches itself only once that layout loads.
-                AddHandler Plugin.ACTAPPL.ApplicationState.LayoutLoaded, AddressOf ACTAPP_LayoutLoaded
                 cboLayout = TryCast(SearchLayout.ControlByType("DevComponents.Editors.ComboBoxEx", Plugin.ACTAPPL), DevComponents.Editors.ComboBoxEx)
                 If Not cboLayout Is Nothing Then
+                    ' This is attached before the selection starts, so the load of the new layout is
+                    ' not missed. The handler detaches itself only once that layout loads.
+                    AddHandler Plugin.ACTAPPL.ApplicationState.LayoutLoaded, AddressOf ACTAPP_LayoutLoaded
                     ' The list is rebuilt after RefreshAvailableLayouts so that the new layout is
                     ' among the items the timer searches.
                     cboLayout.Items.Clear()
