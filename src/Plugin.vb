@@ -317,7 +317,7 @@ Friend Class QBLayoutManager
 
     Try
       Select Case lt
-        Case Act.UI.LayoutDesigner.LayoutType.ActiveLayout
+        Case Act.UI.LayoutDesigner.LayoutType.Company
 
           If Exponenciel.ACTExpo.ACTFunctions.GetCurrentVersionOfACT(Plugin.ACTAPPL) = Exponenciel.ACTExpo.ExponencielAddon.ActVersion.ACT2012 Then
             myLayoutStream = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(System.Reflection.Assembly.GetExecutingAssembly.FullName.Split(",")(0) & ".2012.aly")
@@ -329,7 +329,7 @@ Friend Class QBLayoutManager
             myLayoutStream = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(System.Reflection.Assembly.GetExecutingAssembly.FullName.Split(",")(0) & ".2013.aly")
           End If
 
-        Case Act.UI.LayoutDesigner.LayoutType.Default
+        Case Act.UI.LayoutDesigner.LayoutType.Contact
 
           If Exponenciel.ACTExpo.ACTFunctions.GetCurrentVersionOfACT(Plugin.ACTAPPL) = Exponenciel.ACTExpo.ExponencielAddon.ActVersion.ACT2012 Then
             myLayoutStream = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(System.Reflection.Assembly.GetExecutingAssembly.FullName.Split(",")(0) & ".2012.cly")

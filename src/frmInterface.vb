@@ -24,10 +24,10 @@ Public Class frmInterface
 
         'Applying file filter
         Select Case Exponenciel.ACTExpo.ACTFunctions.GetCurrentViewType(Plugin.ACTAPPL)
-            Case Exponenciel.ACTExpo.ACTFunctions.ViewType.Contacts
+            Case Exponenciel.ACTExpo.ACTFunctions.ViewType.ContactView
                 Me.OpenFileDialog1.Filter = "Contact Layouts (*.cly)|*cly"
                 baseDirectory = Plugin.ACTAPPL.ActFramework.SupplementalFileManager.Workgroup.GetTypePath(SupplementalFiles.SupplementalType.ContactLayout, True)
-            Case Exponenciel.ACTExpo.ACTFunctions.ViewType.Company
+            Case Exponenciel.ACTExpo.ACTFunctions.ViewType.CompanyView
                 Me.OpenFileDialog1.Filter = "Company Layouts (*.aly)|*aly"
                 baseDirectory = Plugin.ACTAPPL.ActFramework.SupplementalFileManager.Workgroup.GetTypePath(SupplementalFiles.SupplementalType.CompanyLayout, True)
         End Select
@@ -57,11 +57,11 @@ Public Class frmInterface
 
         If rbCurrent.Checked Then
             Select Case Exponenciel.ACTExpo.ACTFunctions.GetCurrentViewType(Plugin.ACTAPPL)
-                Case Exponenciel.ACTExpo.ACTFunctions.ViewType.Contacts
+                Case Exponenciel.ACTExpo.ACTFunctions.ViewType.ContactView
                     ly = Plugin.ACTAPPL.UILayoutDesignerManager.GetCurrentLayout(LayoutType.Contact)
                     layoutFile = ly.fileName
                     lyType = LayoutType.Contact
-                Case Exponenciel.ACTExpo.ACTFunctions.ViewType.Company
+                Case Exponenciel.ACTExpo.ACTFunctions.ViewType.CompanyView
                     ly = Plugin.ACTAPPL.UILayoutDesignerManager.GetCurrentLayout(LayoutType.Company)
                     layoutFile = ly.fileName
                     lyType = LayoutType.Company
@@ -118,12 +118,12 @@ Public Class frmInterface
                     cboLayout.Items.Clear()
 
                     Select Case Exponenciel.ACTExpo.ACTFunctions.GetCurrentViewType(Plugin.ACTAPPL)
-                        Case Exponenciel.ACTExpo.ACTFunctions.ViewType.Contacts
+                        Case Exponenciel.ACTExpo.ACTFunctions.ViewType.ContactView
                             Dim c As LayoutFileInfo
                             For Each c In Plugin.ACTAPPL.UILayoutDesignerManager.GetAvailableLayouts(LayoutType.Contact)
                                 cboLayout.Items.Add(c.layoutName)
                             Next
-                        Case Exponenciel.ACTExpo.ACTFunctions.ViewType.Company
+                        Case Exponenciel.ACTExpo.ACTFunctions.ViewType.CompanyView
                             Dim c As LayoutFileInfo
                             For Each c In Plugin.ACTAPPL.UILayoutDesignerManager.GetAvailableLayouts(LayoutType.Company)
                                 cboLayout.Items.Add(c.layoutName)

@@ -100,8 +100,6 @@ Namespace Exponenciel.ACTExpo
             Attachment
             CustomActionWindow
             All
-            Contacts = ContactView
-            Company = CompanyView
         End Enum
 
         Public Shared Function GetCurrentViewType(ByVal app As ActApplication) As ViewType

@@ -132,8 +132,6 @@ Namespace Act.UI.LayoutDesigner
     Public Enum LayoutType
         Contact
         Company
-        [Default] = Contact
-        ActiveLayout = Company
     End Enum
 
     Public Class LayoutFileInfo
