@@ -1,5 +1,5 @@
 Imports Act.UI
-Imports Exponenciel.ActExpo
+Imports Exponenciel.ACTExpo
 
 Friend Class Plugin : Implements Act.UI.IPlugin
 
@@ -111,8 +111,8 @@ Friend Class Plugin : Implements Act.UI.IPlugin
 End Class
 Friend Class QBLayoutManager
 
-    Function InsertTab(ByVal LayoutName As String, lt As Act.UI.LayoutDesigner.LayoutType) As Integer
-    ' this function checks of the layout file exists and if yes, it calls another function
+  Function InsertTab(ByVal LayoutName As String, lt As Act.UI.LayoutDesigner.LayoutType) As Integer
+    ' this function checks if the layout file exists and if yes, it calls another function
     ' to import the QB Data tab into the layout 
     ' 1 = OK
     ' 9991 = layout path null or empty
@@ -177,7 +177,7 @@ Friend Class QBLayoutManager
       Dim tabs As System.Xml.XmlNodeList = MyLayoutDoc.SelectNodes("/Layout/Object/Object/Object")
 
       For Each myTab As System.Xml.XmlNode In tabs
-        Dim attrName As Object = myTab.Attributes.GetNamedItem("name").Value
+        Dim attrName As String = myTab.Attributes.GetNamedItem("name").Value
 
         If attrName = "Tabs" Then
           myParentOfImportedNode = myTab
@@ -203,7 +203,7 @@ Friend Class QBLayoutManager
       Next
 
       If myNodeAfterWhichToInsert Is Nothing Then
-        Return (9996)
+        Return 9996
       End If
 
       TabIndex = Me.GetPropertyValue("TabIndex", myNodeAfterWhichToInsert)
@@ -313,7 +313,7 @@ Friend Class QBLayoutManager
     Dim myLayoutDoc As New System.Xml.XmlDocument()
 
     'load stream with layout xml file
-    Dim myLayoutStream As System.IO.UnmanagedMemoryStream = Nothing
+    Dim myLayoutStream As System.IO.Stream = Nothing
 
     Try
       Select Case lt
@@ -356,7 +356,7 @@ Friend Class QBLayoutManager
       Dim tabs As System.Xml.XmlNodeList = myLayoutDoc.SelectNodes("/Layout/Object/Object/Object")
 
       For Each myTab As System.Xml.XmlNode In tabs
-        Dim attrName As Object = myTab.Attributes.GetNamedItem("name").Value
+        Dim attrName As String = myTab.Attributes.GetNamedItem("name").Value
 
         If attrName = "Tabs" Then
 
